@@ -332,7 +332,7 @@ Public Class VLF
             Else
                 ' Zeros pad a short body up to the point, so Body "12", Exp 4 gives "1200".
                 If L < Exp Then
-                    Body = Body & StrDup(Exp - L, "0")
+                    Body = Body & StrDup(CInt(Exp - L), "0")
                     L = Exp
                 End If
                 Pt1 = Left(Body, Exp)
@@ -352,7 +352,7 @@ Public Class VLF
             If Body = "0" Then
                 Ret = "0"
             Else
-                Ret = "0." & StrDup(-Exp, "0") & Body
+                Ret = "0." & StrDup(CInt(-Exp), "0") & Body
             End If
         Else
             ' Exp of -5 or below keeps the body after "0." and appends the exponent unchanged, so
