@@ -282,7 +282,7 @@ Public Class VLF
 
                 If Sign = 1 Then WS = "-" & WS
                 Ret0.VLFExp = Exp
-                Ret0.VLFBody = TailZeroTrim(Left(WS, pN))
+                Ret0.VLFBody = TailZeroTrim(Left(WS, pN + Sign))
             End If
 
         Catch ex2 As Exception

@@ -120,6 +120,13 @@ Public Class VLFTests
     End Sub
 
     <Fact>
+    Public Sub SVConvNegativeOfFullDigitCountKeepsLastDigit()
+        Assert.Equal("123", X.FVLFAbs(3, "-123", E))
+        Assert.Equal(0, E)
+        Assert.Equal("-122", X.FVLFAdd(3, "-123", "1", E))
+    End Sub
+
+    <Fact>
     Public Sub TailRoundHalfAwayFromZero()
         Assert.Equal("0.667", X.FVLFDiv(3, "2", "3", E))
         Assert.Equal("-0.667", X.FVLFDiv(3, "-2", "3", E))
