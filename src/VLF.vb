@@ -554,11 +554,13 @@ Public Class VLF
     Public Function VLFIDiv(ByVal pN As Integer, ByVal pX As VLFloating, ByVal pY As VLFloating, ByRef pErr As Integer) As VLFAddIn.VLFloating
         Dim Ret As VLFloating
 
-        ' The quotient is rounded to pN digits before it is truncated, so the integer part is that
-        ' of the rounded quotient.
-        Ret = VLFDiv(pN, pX, pY, pErr)
+        ' The quotient is taken to 2 * pN + 1 digits, so rounding cannot carry it up to the next
+        ' integer: 999 / 2 at pN = 3 gives 499. An integer part longer than pN digits is that of
+        ' the quotient rounded to pN digits, as every result is.
+        Ret = VLFDiv(2 * pN + 1, pX, pY, pErr)
         If pErr = 0 Then
             Ret = VLFTrunc(Ret)
+            If VLFLn(Ret) > pN Then Ret = VLFTrunc(VLFDiv(pN, pX, pY, pErr))
         Else
             Ret.VLFExp = 0
             Ret.VLFBody = "0"

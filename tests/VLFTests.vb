@@ -43,12 +43,14 @@ Public Class VLFTests
     <Fact>
     Public Sub IDiv()
         Assert.Equal("-3", X.FVLFIDiv(30, "-7", "2", E))
+        Assert.Equal("499", X.FVLFIDiv(3, "999", "2", E))
     End Sub
 
     <Fact>
     Public Sub ModTakesSignOfX()
         Assert.Equal("-1", X.FVLFMod(30, "-7", "3", E))
         Assert.Equal("1.5", X.FVLFMod(30, "7.5", "2", E))
+        Assert.Equal("1", X.FVLFMod(3, "999", "2", E))
     End Sub
 
     <Fact>
