@@ -1,5 +1,5 @@
 ''' <summary>
-''' IVLFの各メンバー（ジョブ）と、それらが拠り所とする規則のテスト
+''' IVLFの各メンバーと、それらが使う変換・丸め・エラー処理のテスト
 ''' ワークブックと同じく New VLF() を IVLF として呼び出します。
 ''' </summary>
 ''' <remarks></remarks>
@@ -8,7 +8,7 @@ Public Class VLFTests
     Private ReadOnly X As IVLF = New VLF()
     Private E As Integer
 
-#Region "ジョブ"
+#Region "メンバー"
 
     <Fact>
     Public Sub Abs()
@@ -100,7 +100,7 @@ Public Class VLFTests
 
 #End Region
 
-#Region "規則"
+#Region "変換・丸め・エラー処理"
 
     <Fact>
     Public Sub SVConvCodes()
